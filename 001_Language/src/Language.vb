@@ -340,7 +340,7 @@ Public Module Language
                                 Languages.Update_UpdateButton = Value
                             ElseIf Tag = "Settings_Name" Then
                                 Languages.Settings_Name = Value
-                            ElseIf Tag = "Settings_languageLabel" Then
+                            ElseIf Tag = "Settings_LanguageLabel" Then
                                 Languages.Settings_LanguageLabel = Value
                             ElseIf Tag = "Settings_WinCheckBox" Then
                                 Languages.Settings_WinCheckBox = Value

@@ -78,7 +78,7 @@ Public Class EvoKey
                 ModifierNr = 3
             Case 4
                 Me.aModifier = Modifier.ControlKey Or Modifier.AltKey
-                aModifierName = "Control + Alt  + "
+                aModifierName = "Control + Alt + "
                 ModifierNr = 4
             Case 5
                 Me.aModifier = Modifier.AltKey Or Modifier.ShiftKey
@@ -90,7 +90,7 @@ Public Class EvoKey
                 ModifierNr = 6
             Case 7
                 Me.aModifier = Modifier.AltKey Or Modifier.ControlKey Or Modifier.ShiftKey
-                aModifierName = "Control+ Alt + Shift + "
+                aModifierName = "Control + Alt + Shift + "
                 ModifierNr = 7
             Case 8
                 Me.aModifier = Nothing

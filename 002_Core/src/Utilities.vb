@@ -130,10 +130,12 @@ Public Module Utilities
             Return Keys.Apps
         ElseIf Keyx.Contains("ATTN") Then
             Return Keys.Attn
+        ElseIf Keyx.Contains("BROWSERBACK") Then
+            Return Keys.BrowserBack
+        ElseIf Keyx.Contains("OEMBACKSLASH") Then
+            Return Keys.OemBackslash
         ElseIf Keyx.Contains("BACK") Then
             Return Keys.Back
-        ElseIf Keyx.Contains("BROWSERBACK") Then
-            Return Keys.F5
         ElseIf Keyx.Contains("BROWSERFAVORITES") Then
             Return Keys.BrowserFavorites
         ElseIf Keyx.Contains("BROWSERFORWARD") Then
@@ -152,10 +154,32 @@ Public Module Utilities
             Return Keys.Capital
         ElseIf Keyx.Contains("CAPSLOCK") Then
             Return Keys.CapsLock
+        ElseIf Keyx.Contains("OEMCLEAR") Then
+            Return Keys.OemClear
         ElseIf Keyx.Contains("CLEAR") Then
             Return Keys.Clear
         ElseIf Keyx.Contains("CRSEL") Then
             Return Keys.CrSel
+        ElseIf Keyx.Contains("NUMPAD0") Then
+            Return Keys.NumPad0
+        ElseIf Keyx.Contains("NUMPAD1") Then
+            Return Keys.NumPad1
+        ElseIf Keyx.Contains("NUMPAD2") Then
+            Return Keys.NumPad2
+        ElseIf Keyx.Contains("NUMPAD3") Then
+            Return Keys.NumPad3
+        ElseIf Keyx.Contains("NUMPAD4") Then
+            Return Keys.NumPad4
+        ElseIf Keyx.Contains("NUMPAD5") Then
+            Return Keys.NumPad5
+        ElseIf Keyx.Contains("NUMPAD6") Then
+            Return Keys.NumPad6
+        ElseIf Keyx.Contains("NUMPAD7") Then
+            Return Keys.NumPad7
+        ElseIf Keyx.Contains("NUMPAD8") Then
+            Return Keys.NumPad8
+        ElseIf Keyx.Contains("NUMPAD9") Then
+            Return Keys.NumPad9
         ElseIf Keyx.Contains("D0") Then
             Return Keys.D0
         ElseIf Keyx.Contains("D1") Then
@@ -246,9 +270,9 @@ Public Module Utilities
             Return Keys.F24
         ElseIf Keyx.Contains("FINALMODE") Then
             Return Keys.FinalMode
-        ElseIf Keyx.Contains("MANGUELMODE") Then
+        ElseIf Keyx.Contains("HANGUELMODE") Then
             Return Keys.KanaMode
-        ElseIf Keyx.Contains("MANGUEMODE") Then
+        ElseIf Keyx.Contains("HANGULMODE") Then
             Return Keys.KanaMode
         ElseIf Keyx.Contains("HANJAMODE") Then
             Return Keys.KanjiMode
@@ -264,7 +288,7 @@ Public Module Utilities
             Return Keys.IMEConvert
         ElseIf Keyx.Contains("IMEMODECHANGE") Then
             Return Keys.IMEModeChange
-        ElseIf Keyx.Contains("IENONCONVERT") Then
+        ElseIf Keyx.Contains("IMENONCONVERT") Then
             Return Keys.IMENonconvert
         ElseIf Keyx.Contains("INSERT") Then
             Return Keys.Insert
@@ -274,9 +298,9 @@ Public Module Utilities
             Return Keys.KanaMode
         ElseIf Keyx.Contains("KANJIMODE") Then
             Return Keys.KanjiMode
-        ElseIf Keyx.Contains("LAUNCHAOOLICATION1") Then
+        ElseIf Keyx.Contains("LAUNCHAPPLICATION1") Then
             Return Keys.LaunchApplication1
-        ElseIf Keyx.Contains("LAUNCHAOOLICATION2") Then
+        ElseIf Keyx.Contains("LAUNCHAPPLICATION2") Then
             Return Keys.LaunchApplication2
         ElseIf Keyx.Contains("LAUNCHMAIL") Then
             Return Keys.LaunchMail
@@ -304,26 +328,6 @@ Public Module Utilities
             Return Keys.None
         ElseIf Keyx.Contains("NUMLOCK") Then
             Return Keys.NumLock
-        ElseIf Keyx.Contains("NUMPAD0") Then
-            Return Keys.NumPad0
-        ElseIf Keyx.Contains("NUMPAD1") Then
-            Return Keys.NumPad1
-        ElseIf Keyx.Contains("NUMPAD2") Then
-            Return Keys.NumPad2
-        ElseIf Keyx.Contains("NUMPAD3") Then
-            Return Keys.NumPad3
-        ElseIf Keyx.Contains("NUMPAD4") Then
-            Return Keys.NumPad4
-        ElseIf Keyx.Contains("NUMPAD5") Then
-            Return Keys.NumPad5
-        ElseIf Keyx.Contains("NUMPAD6") Then
-            Return Keys.NumPad6
-        ElseIf Keyx.Contains("NUMPAD7") Then
-            Return Keys.NumPad7
-        ElseIf Keyx.Contains("NUMPAD8") Then
-            Return Keys.NumPad8
-        ElseIf Keyx.Contains("NUMPAD9") Then
-            Return Keys.NumPad9
         ElseIf Keyx.Replace("CONTROL + ", "").Replace("SHIFT + ", "").Replace("ALT + ", "") = "OEM1" Then
             Return Keys.Oem1
         ElseIf Keyx.Contains("OEM102") Then
@@ -342,10 +346,6 @@ Public Module Utilities
             Return Keys.Oem7
         ElseIf Keyx.Contains("OEM8") Then
             Return Keys.Oem8
-        ElseIf Keyx.Contains("OEMBACKSLASH") Then
-            Return Keys.OemBackslash
-        ElseIf Keyx.Contains("OEMCLEAR") Then
-            Return Keys.OemClear
         ElseIf Keyx.Contains("OEMCLOSEBRACKETS") Then
             Return Keys.OemCloseBrackets
         ElseIf Keyx.Contains("OEMCOMMA") Then
@@ -366,7 +366,7 @@ Public Module Utilities
             Return Keys.OemQuotes
         ElseIf Keyx.Contains("OEMSEMICOLON") Then
             Return Keys.OemSemicolon
-        ElseIf Keyx.Contains("OEMTITLE") Then
+        ElseIf Keyx.Contains("OEMTILDE") Then
             Return Keys.Oemtilde
         ElseIf Keyx.Contains("PA1") Then
             Return Keys.Pa1
@@ -396,10 +396,10 @@ Public Module Utilities
             Return Keys.RMenu
         ElseIf Keyx.Contains("SCROLL") Then
             Return Keys.Scroll
-        ElseIf Keyx.Contains("SELECT") Then
-            Return Keys.Select
         ElseIf Keyx.Contains("SELECTMEDIA") Then
             Return Keys.SelectMedia
+        ElseIf Keyx.Contains("SELECT") Then
+            Return Keys.Select
         ElseIf Keyx.Contains("SEPARATOR") Then
             Return Keys.Separator
         ElseIf Keyx.Contains("SLEEP") Then
