@@ -9,12 +9,20 @@ Public MustInherit Class TestHost
 
     Protected Const RunKeyPath As String = "Software\Microsoft\Windows\CurrentVersion\Run"
     Protected ReadOnly LanguagesFolder As String = Path.Combine(Application.StartupPath, "Languages")
-    Private ReadOnly MadeRunKey As Boolean
+    ''' <summary>
+    ''' The topmost key of the Run key's path that the test makes, if one was missing.
+    ''' </summary>
+    Private ReadOnly MadeKey As String
 
     Protected Sub New()
         Registry.CurrentUser.DeleteSubKeyTree(RegistryPathMin, False)
-        MadeRunKey = Registry.CurrentUser.OpenSubKey(RunKeyPath) Is Nothing
-        If MadeRunKey Then Registry.CurrentUser.CreateSubKey(RunKeyPath)
+        Dim Parts() As String = Split(RunKeyPath, "\")
+        For I As Integer = 1 To Parts.Length
+            MadeKey = Join(Parts.Take(I).ToArray(), "\")
+            If Registry.CurrentUser.OpenSubKey(MadeKey) Is Nothing Then Exit For
+            MadeKey = Nothing
+        Next
+        Registry.CurrentUser.CreateSubKey(RunKeyPath)
         HotKeys.Clear()
         Utilities.Buffer.Clear()
     End Sub
@@ -24,7 +32,7 @@ Public MustInherit Class TestHost
             HotKey.Unregister()
         Next
         Registry.CurrentUser.DeleteSubKeyTree(RegistryPathMin, False)
-        If MadeRunKey Then Registry.CurrentUser.DeleteSubKeyTree(RunKeyPath, False)
+        If MadeKey IsNot Nothing Then Registry.CurrentUser.DeleteSubKeyTree(MadeKey, False)
         If Directory.Exists(LanguagesFolder) Then Directory.Delete(LanguagesFolder, True)
     End Sub
 
