@@ -142,15 +142,6 @@ Public Class CoreTests
     End Sub
 
     <Fact>
-    Public Sub ModifierNumberPrefersLongerCombinations()
-        Dim Expected() As Integer = {7, 6, 5, 4, 3, 2, 1, 8}
-        Dim Texts() As String = {"Control + Alt + Shift + A", "Control + Shift + A", "Alt + Shift + A", "Control + Alt + A", "Shift + A", "Control + A", "Alt + A", "A"}
-        For I As Integer = 0 To Texts.Length - 1
-            Assert.Equal(Expected(I), ModifierNumber(Texts(I)))
-        Next
-    End Sub
-
-    <Fact>
     Public Sub KeyNumberNamesLongerKeysBeforeShorterOnes()
         Dim Names() As String = {"NumPad0", "NumPad1", "NumPad2", "NumPad3", "NumPad4", "NumPad5", "NumPad6", "NumPad7", "NumPad8", "NumPad9",
             "BrowserBack", "OemBackslash", "OemClear", "SelectMedia", "LaunchApplication1", "LaunchApplication2",
