@@ -11,15 +11,18 @@ Public Class LanguageTests
     Public Sub GetLanguagesListsFilesStoredChoiceAndTranslators()
         WriteLang("Deutsch", " Deutsch ", "Hans", "Show_Name", "Zeigen")
         WriteLang("Francais", "Francais", " Marie ", "Show_Name", "Montrer")
+        WriteInvalidLangs()
         Registry.CurrentUser.OpenSubKey(RegistryPathMin, True).SetValue("Language", "Deutsch")
 
         GetLanguages()
 
-        Assert.Equal(2, Langs.Count)
+        Assert.Equal(4, Langs.Count)
         Assert.Equal("Deutsch", Lang)
-        Assert.Equal(3, ProgramTranslator.Length)
-        For I As Integer = 0 To 1
-            Dim Expected As String = If(Path.GetFileName(Langs(I)) = "Deutsch.lang", "Deutsch - Hans", "Francais - Marie")
+        Assert.Equal(5, ProgramTranslator.Length)
+        For I As Integer = 0 To 3
+            Dim Expected As String = Nothing
+            If Path.GetFileName(Langs(I)) = "Deutsch.lang" Then Expected = "Deutsch - Hans"
+            If Path.GetFileName(Langs(I)) = "Francais.lang" Then Expected = "Francais - Marie"
             Assert.Equal(Expected, ProgramTranslator(I + 1))
         Next
     End Sub
@@ -66,6 +69,14 @@ Public Class LanguageTests
         GetLanguage(Path.Combine(LanguagesFolder, "Blank.lang"))
         Assert.Equal("Show", Languages.Show_Name)
         Assert.Equal("Blank", StoredValue(RegistryPathMin, "Language"))
+
+        WriteInvalidLangs()
+        For Each Name As String In {"Broken", "NoMail"}
+            Languages = New Lng
+            GetLanguage(Path.Combine(LanguagesFolder, Name & ".lang"))
+            Assert.Equal("Show", Languages.Show_Name)
+            Assert.Equal("English", NativeName)
+        Next
     End Sub
 
     <Fact>
@@ -91,6 +102,14 @@ Public Class LanguageTests
         SetSettingsLanguage("Deutsch")
         Assert.Equal("Other", StoredValue(RegistryPathMin, "Language"))
         Assert.Equal("Unchanged", Languages.Show_Name)
+    End Sub
+
+    ''' <summary>
+    ''' Two files that pass the text check: one is not well-formed XML, one lacks Email.
+    ''' </summary>
+    Private Sub WriteInvalidLangs()
+        File.WriteAllText(Path.Combine(LanguagesFolder, "Broken.lang"), "<Language NativeName=""Broken"" Translator=""X"" Email=""e"">")
+        File.WriteAllText(Path.Combine(LanguagesFolder, "NoMail.lang"), "<Language NativeName=""NoMail"" Translator=""X""></Language>")
     End Sub
 
     <Fact>

@@ -94,19 +94,24 @@ Public Module Language
             Lang = LReg.GetValue("Language")
 
             For Each Item As String In Langs
-                Dim xmlDoc As New XPathDocument(Item)
-                Dim xmlNav As XPathNavigator
-                xmlNav = xmlDoc.CreateNavigator()
-                ' The root Language element matches only if it carries all three attributes:
-                ' NativeName, Translator and Email.
-                xmlNav = xmlNav.SelectSingleNode("Language[@NativeName and @Translator and @Email]")
+                Dim xmlNav As XPathNavigator = Nothing
+                Try
+                    Dim xmlDoc As New XPathDocument(Item)
+                    xmlNav = xmlDoc.CreateNavigator()
+                    ' The root Language element matches only if it carries all three attributes:
+                    ' NativeName, Translator and Email.
+                    xmlNav = xmlNav.SelectSingleNode("Language[@NativeName and @Translator and @Email]")
+                Catch ex As Xml.XmlException
+                    ' A file that is not well-formed XML leaves xmlNav as Nothing.
+                End Try
                 ' Each file grows the array by one slot before filling the last slot. Slot 0 is
                 ' never written by this loop, so for 3 language files the length is 4 and the
                 ' entries sit at indexes 1 to 3.
                 ReDim Preserve ProgramTranslator(ProgramTranslator.Length)
                 ' Each entry is "NativeName - Translator" with both attributes trimmed, for
-                ' example "Deutsch - Name". The entries follow the order of Langs.
-                ProgramTranslator(ProgramTranslator.Length - 1) = xmlNav.GetAttribute("NativeName", xmlNav.NamespaceURI).Trim & " - " & xmlNav.GetAttribute("Translator", xmlNav.NamespaceURI).Trim
+                ' example "Deutsch - Name". The entries follow the order of Langs, and an invalid
+                ' file keeps its slot as Nothing.
+                If xmlNav IsNot Nothing Then ProgramTranslator(ProgramTranslator.Length - 1) = xmlNav.GetAttribute("NativeName", xmlNav.NamespaceURI).Trim & " - " & xmlNav.GetAttribute("Translator", xmlNav.NamespaceURI).Trim
             Next
         Else
             ' With no Languages folder, the key is opened writable and the stored choice is forced
@@ -214,17 +219,27 @@ Public Module Language
                 ' This is a plain text check made before any XML parsing. The file must contain
                 ' the literal "<Language NativeName=", so NativeName has to be the first
                 ' attribute, with exactly one space after the element name.
-                If New IO.StreamReader(Path).ReadToEnd.Contains("<Language NativeName=") = False Then
+                If IO.File.ReadAllText(Path).Contains("<Language NativeName=") = False Then
                     MsgBox("Because the selected language has an invalid language file, the Default language will be used", MsgBoxStyle.Information, "Invalid Language")
                     LReg = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\EvoKeys", True)
                     LReg.SetValue("Language", "Default")
                     GetDefault()
                 Else
                     ' Only parsed after the text check above has passed.
-                    Dim xmlDoc As New XPathDocument(Path)
-                    Dim xmlNav As XPathNavigator
-                    xmlNav = xmlDoc.CreateNavigator()
-                    xmlNav = xmlNav.SelectSingleNode("Language[@NativeName and @Translator and @Email]")
+                    Dim xmlNav As XPathNavigator = Nothing
+                    Try
+                        Dim xmlDoc As New XPathDocument(Path)
+                        xmlNav = xmlDoc.CreateNavigator()
+                        xmlNav = xmlNav.SelectSingleNode("Language[@NativeName and @Translator and @Email]")
+                    Catch ex As Xml.XmlException
+                        ' A file that is not well-formed XML leaves xmlNav as Nothing.
+                    End Try
+                    ' A file that is not well-formed, or whose Language element lacks one of the
+                    ' three attributes, uses the built-in texts and leaves the stored choice.
+                    If xmlNav Is Nothing Then
+                        GetDefault()
+                        Exit Sub
+                    End If
 
                     ' The attribute values are trimmed before the length check below.
                     NativeName = xmlNav.GetAttribute("NativeName", xmlNav.NamespaceURI).Trim
