@@ -125,7 +125,7 @@ Public Class EvoKey
             regKey = Registry.CurrentUser.OpenSubKey("Software\EvoKeys", True)
             ' The given name becomes the subkey name, so two shortcuts with the same name
             ' share one entry, and the last one saved wins.
-            regKey.CreateSubKey(TheName)                            'Create subkey
+            regKey.CreateSubKey(TheName).Close()                    'Create subkey
 
             regKey = Registry.CurrentUser.OpenSubKey("Software\EvoKeys\" & TheName, True)
             regKey.SetValue("Name", TheName)                        'Saving data
@@ -142,6 +142,7 @@ Public Class EvoKey
             ' A newly saved shortcut is always marked enabled, even if it was switched off
             ' before.
             regKey.SetValue("Enabled", "True")
+            regKey.Close()
             Return True                                             'Success!
         Catch ex As Exception
             Return False                                            'Failure :(
