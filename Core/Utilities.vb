@@ -403,7 +403,7 @@ Public Module Utilities
         ElseIf Keyx.Contains("SEPARATOR") Then
             Return Keys.Separator
         ElseIf Keyx.Contains("SLEEP") Then
-            Return 95
+            Return Keys.Sleep
         ElseIf Keyx.Contains("SNAPSHOT") Then
             Return Keys.Snapshot
         ElseIf Keyx.Contains("SPACE") Then
