@@ -271,11 +271,11 @@ Public Module Utilities
         ElseIf Keyx.Contains("FINALMODE") Then
             Return Keys.FinalMode
         ElseIf Keyx.Contains("HANGUELMODE") Then
-            Return Keys.KanaMode
+            Return Keys.HanguelMode
         ElseIf Keyx.Contains("HANGULMODE") Then
-            Return Keys.KanaMode
+            Return Keys.HangulMode
         ElseIf Keyx.Contains("HANJAMODE") Then
-            Return Keys.KanjiMode
+            Return Keys.HanjaMode
         ElseIf Keyx.Contains("HELP") Then
             Return Keys.Help
         ElseIf Keyx.Contains("HOME") Then
