@@ -7,7 +7,7 @@ Public Class CoreTests
         MyHandle = New IntPtr(77)
     End Sub
 
-    Private Function NewHotKey(ByVal Name As String, ByVal Key As Keys, Optional ByVal Modifier As Integer = 6, Optional ByVal Style As Integer = 4) As EvoKey
+    Private Function NewHotKey(ByVal Name As String, ByVal Key As Keys, Optional ByVal Modifier As Integer = ControlShift, Optional ByVal Style As Integer = 4) As EvoKey
         Dim HotKey As New EvoKey(MyHandle, Name, Key, Modifier, "/bin/echo", "hello", Style)
         HotKeys.Add(HotKey)
         Return HotKey
